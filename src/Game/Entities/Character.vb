@@ -42,7 +42,7 @@ Namespace Game.Entities
       Public Overrides Sub Update()
          MyBase.Update()
 
-         _MoveTimer += Timer.Instance.CurrentTime
+         _MoveTimer += 1
          ' A step is taken only when the accumulated count is an exact multiple of 20.
          If HasArrived = False And _MoveTimer Mod 20 = 0 Then 'only move every 20 frames
             If _WaitTime <= 0 Then

@@ -1,0 +1,38 @@
+#Region "Imports"
+
+Imports System.IO
+Imports System.Xml.Linq
+#End Region
+
+Namespace Global.TiledBasic
+    Public Class TmxTileset
+        ''' <summary>
+        ''' The tileset's image; Nothing for a tileset without one.
+        ''' </summary>
+        Public Property Image As TmxImage
+
+        Public Sub New(xTileset As XElement, tmxDir As String)
+            ' A tileset kept in its own TSX file is read from there, relative to the map.
+            Dim source As String = xTileset.Attribute("source")
+            If source IsNot Nothing Then
+                source = Path.Combine(tmxDir, source)
+                xTileset = XDocument.Load(source).Element("tileset")
+                tmxDir = Path.GetDirectoryName(source)
+            End If
+
+            Dim xImage = xTileset.Element("image")
+            If xImage IsNot Nothing Then Image = New TmxImage(xImage, tmxDir)
+        End Sub
+    End Class
+
+    Public Class TmxImage
+        ''' <summary>
+        ''' The image file's path, joined to the folder of the file that names it.
+        ''' </summary>
+        Public Property Source As String
+
+        Public Sub New(xImage As XElement, Optional tmxDir As String = "")
+            Source = Path.Combine(tmxDir, xImage.Attribute("source"))
+        End Sub
+    End Class
+End Namespace

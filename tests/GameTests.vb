@@ -1,0 +1,199 @@
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' The program as it runs: MainForm on the shipped map under an X display, with its own message
+''' loop on a thread of its own, as Program.Main runs it.
+''' </summary>
+Public Class MainFormTests
+    ''' <summary>
+    ''' Reaches the form's mouse and key handlers as the window's events do.
+    ''' </summary>
+    Private Class UserForm : Inherits MainForm
+        Sub Press(key As Keys)
+            Invoke(Sub() OnKeyDown(New KeyEventArgs(key)))
+        End Sub
+
+        Sub RightButton(down As Boolean)
+            Dim e As New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)
+            Invoke(Sub() If down Then OnMouseDown(e) Else OnMouseUp(e))
+        End Sub
+    End Class
+
+    Private _Form As UserForm
+    Private _Ui As Thread
+
+    Private Function Field(Of T)(name As String) As T
+        Return CType(GetType(MainForm).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_Form), T)
+    End Function
+
+    ''' <summary>
+    ''' Lets the window play until the condition holds or the seconds run out.
+    ''' </summary>
+    Private Shared Sub Play(seconds As Integer, Optional until As Func(Of Boolean) = Nothing)
+        Dim deadline = DateTime.Now.AddSeconds(seconds)
+        Do While DateTime.Now < deadline AndAlso (until Is Nothing OrElse Not until())
+            Thread.Sleep(50)
+        Loop
+    End Sub
+
+    <OneTimeSetUp>
+    Public Sub Start()
+        _Ui = New Thread(Sub()
+                             _Form = New UserForm()
+                             Application.Run(_Form)
+                         End Sub)
+        _Ui.SetApartmentState(ApartmentState.STA)
+        _Ui.Start()
+        Play(10, Function() _Form IsNot Nothing AndAlso _Form.IsHandleCreated AndAlso Field(Of List(Of Sprite))("_Entities") IsNot Nothing)
+    End Sub
+
+    <OneTimeTearDown>
+    Public Sub [Stop]()
+        Field(Of MultimediaTimer)("_MainTimer").Stop()
+        If _Ui.IsAlive Then _Form.Invoke(Sub() _Form.Close())
+    End Sub
+
+    ''' <summary>
+    ''' The shack's block covers the pixels 256 to 447 across and 64 to 223 down.
+    ''' </summary>
+    <TestCase(150, 150, 1, 0, 300, True, 256, 150), Order(1)>
+    <TestCase(550, 150, -1, 0, 300, True, 447, 150)>
+    <TestCase(150, 150, 0, 1, 300, False, 0, 0)>
+    Public Sub StartLoadsTheSceneAndARayStopsAtTheFirstSolidPixel(x As Integer, y As Integer, dx As Integer, dy As Integer, length As Integer, collides As Boolean, hitX As Integer, hitY As Integer)
+        Dim scene = Field(Of Scene)("_Scene")
+
+        Dim result = scene.RayCast(New Vector(x, y), New Vector(dx, dy), length)
+
+        Assert.That(result.DoCollide, [Is].EqualTo(collides))
+        If collides Then Assert.That(CType(result.Position, Point), [Is].EqualTo(New Point(hitX, hitY)))
+    End Sub
+
+    <Test, Order(2)>
+    Public Sub TheTimerAndPaintingTakeTheMinerToTheGoldmineWhereHeDigs()
+        Dim miner = CType(Field(Of List(Of Sprite))("_Entities")(0), Miner)
+
+        Play(60, Function() miner.GoldCarried > 0)
+
+        Assert.That(miner.Location, [Is].EqualTo(LocationType.Goldmine))
+        Assert.That(miner.GoldCarried, [Is].GreaterThan(0))
+        Assert.That(New Point(miner.X, miner.Y), [Is].EqualTo(MapManager.Instance.RequestDestination(LocationType.Goldmine)))
+    End Sub
+
+    <Test, Order(3)>
+    Public Sub RightButtonDragMovesTheBlueDot()
+        _Form.RightButton(True)
+        Assert.That(Cursor.Position, [Is].EqualTo(New Point(_Form.Left + 150, _Form.Top + 150)))
+
+        _Form.Invoke(Sub() Cursor.Position = _Form.PointToScreen(New Point(400, 500)))
+        Play(1)
+        _Form.RightButton(False)
+        Play(1)
+
+        Assert.That(Field(Of Vector)("_StartPosition"), [Is].EqualTo(New Vector(400, 500)))
+    End Sub
+
+    <Test, Order(4)>
+    Public Sub F5StartsTheSimulationAnewAndEscapeQuits()
+        Dim miner = Field(Of List(Of Sprite))("_Entities")(0)
+
+        _Form.Press(Keys.F5)
+
+        Dim entities = Field(Of List(Of Sprite))("_Entities")
+        Assert.That(entities(0), [Is].Not.SameAs(miner))
+        Assert.That(EntityManager.Instance.GetEntityFromID(EntityType.em_Miner), [Is].SameAs(entities(0)))
+        Assert.That(EntityManager.Instance.GetEntityFromID(EntityType.em_Wife), [Is].SameAs(entities(1)))
+
+        _Form.Press(Keys.Escape)
+
+        Assert.That(_Ui.Join(5000), [Is].True)
+    End Sub
+End Class
+
+Public Class GameTests
+    <Test>
+    Public Sub HiHoneyImHomeStartsTheStewAndStewReadyReachesTheMiner()
+        MapManager.Instance.Databind("WestWorld.tmx")
+        Dim miner As New Miner(EntityType.em_Miner)
+        Dim wife As New Wife(EntityType.em_Wife)
+        EntityManager.Instance.Initialize()
+        EntityManager.Instance.RegisterEntity(miner)
+        EntityManager.Instance.RegisterEntity(wife)
+
+        ' The first update enters GoHomeAndSleepTilRested; the second, at the shack, greets her.
+        miner.Update()
+        miner.Update()
+        Assert.That(wife.StateMachine.Current, [Is].SameAs(CookStew.Instance))
+
+        ' He is back home resting when the stew that she puts on is ready.
+        miner.StateMachine.ChangeState(GoHomeAndSleepTilRested.Instance)
+        CookStew.Instance.Execute(wife)
+        MessageDispatcher.Instance.DispatchDelayedMessages()
+        Assert.That(wife.Cooking, [Is].True)
+        WestWorld.Game.Timer.Instance.CurrentTime += 2
+        MessageDispatcher.Instance.DispatchDelayedMessages()
+
+        Assert.That(miner.StateMachine.Current, [Is].SameAs(EatStew.Instance))
+        Assert.That(wife.Cooking, [Is].False)
+    End Sub
+
+    <TestCase(5, 300, 5, 0)>
+    <TestCase(400, 5, 0, 5)>
+    <TestCase(795, 595, -5, -5)>
+    Public Sub TheMouseAtAnEdgeScrollsTheCamera(mouseX As Integer, mouseY As Integer, dx As Single, dy As Single)
+        Dim raised As PointF
+        Dim handler As Utility.CameraUpdatingHandler = Sub(x, y) raised = New PointF(x, y)
+        Dim before As New PointF(Configuration.X, Configuration.Y)
+        AddHandler Utility.TriggerCameraUpdate, handler
+
+        Utility.UpdateCamera(New Point(mouseX, mouseY), 800, 600, 100)
+
+        RemoveHandler Utility.TriggerCameraUpdate, handler
+        Assert.That(New PointF(Configuration.X, Configuration.Y), [Is].EqualTo(New PointF(before.X + dx, before.Y + dy)))
+        Assert.That(raised, [Is].EqualTo(New PointF(Configuration.X, Configuration.Y)))
+    End Sub
+End Class
+
+Public Class RulesTests
+    ''' <summary>
+    ''' A 3 x 2 tile whose only opaque pixel is its top-left one.
+    ''' </summary>
+    <TestCase(False, False, 0, 0)>
+    <TestCase(True, False, 2, 0)>
+    <TestCase(False, True, 0, 1)>
+    <TestCase(True, True, 2, 1)>
+    Public Sub ATileIsSolidWhereItsFlippedPixelIsOpaque(horizontal As Boolean, vertical As Boolean, solidX As Integer, solidY As Integer)
+        Dim bitmap As New Bitmap(3, 2)
+        bitmap.SetPixel(0, 0, Color.Brown)
+        Dim tile As New Tile(0, 0, Point.Empty) With {.Bitmap = bitmap, .HorizontalFlip = horizontal, .VerticalFlip = vertical}
+
+        tile.BuildSolidityMap()
+
+        For x = 0 To 2
+            For y = 0 To 1
+                Assert.That(tile.SolidityMap(x, y), [Is].EqualTo(x = solidX AndAlso y = solidY), $"pixel {x}, {y}")
+            Next
+        Next
+    End Sub
+
+    Private Class Walker : Inherits Sprite
+        Sub New()
+            MyBase.New(0, 0, 32, 32, 1, 3, 0, Nothing)
+        End Sub
+    End Class
+
+    <Test>
+    Public Sub ASpriteFacesItsWayAndStepsThroughItsFrames()
+        Dim sprite As New Walker()
+        Dim seen As New List(Of Point)
+        For Each move In {New Point(10, 0), New Point(0, -10), New Point(-10, 0), New Point(0, 0), New Point(0, 10)}
+            sprite.X += move.X
+            sprite.Y += move.Y
+            sprite.Update()
+            seen.Add(New Point(sprite.CurrentX, sprite.CurrentY))
+        Next
+
+        ' Rows: 0 down, 32 left, 64 right, 96 up; three frames 32 px apart, then back to the first.
+        Assert.That(seen, [Is].EqualTo({New Point(32, 64), New Point(64, 96), New Point(0, 32), New Point(32, 32), New Point(64, 0)}))
+    End Sub
+End Class
