@@ -202,6 +202,10 @@ Public Class Scene
 
     Private Function IsPointTraversable(x As Integer, y As Integer) As Boolean
 
+        ' The map is drawn at the scene's offset, so the window pixel is moved back onto the map.
+        x -= Me.X
+        y -= Me.Y
+
         ' Math.Floor keeps negative pixels on negative tile indices. Integer division would round
         ' -5 \ 32 up to tile 0.
         Dim i = CInt(Math.Floor(x / CSng(tileSize)))

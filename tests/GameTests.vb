@@ -55,13 +55,17 @@ Public Class MainFormTests
     End Sub
 
     ''' <summary>
-    ''' The shack's block covers the pixels 256 to 447 across and 64 to 223 down.
+    ''' The shack's block covers the pixels 256 to 447 across and 64 to 223 down of the map, which
+    ''' the camera at start, (0, 24), draws from 88 down.
     ''' </summary>
     <TestCase(150, 150, 1, 0, 300, True, 256, 150), Order(1)>
     <TestCase(550, 150, -1, 0, 300, True, 447, 150)>
     <TestCase(150, 150, 0, 1, 300, False, 0, 0)>
+    <TestCase(300, 0, 0, 1, 300, True, 300, 88)>
     Public Sub StartLoadsTheSceneAndARayStopsAtTheFirstSolidPixel(x As Integer, y As Integer, dx As Integer, dy As Integer, length As Integer, collides As Boolean, hitX As Integer, hitY As Integer)
         Dim scene = Field(Of Scene)("_Scene")
+        ' The timer's camera update, with the mouse away from the edges, puts the scene at the camera.
+        Utility.UpdateCamera(New Point(400, 300), 800, 600, 100)
 
         Dim result = scene.RayCast(New Vector(x, y), New Vector(dx, dy), length)
 

@@ -37,7 +37,10 @@ Public Class MapTests
 </data>")>
     <TestCase("<data encoding=""base64"" compression=""zlib"">eJxjZGBgYAJiZgaGBhYGBgdWBgYFNgaGAwALGAG2</data>")>
     Public Sub EachEncodingGivesTheSameTilesWithTheirFlipsCleared(data As String)
+        Dim camera As New PointF(Configuration.X, Configuration.Y)
         Dim map = LoadMap(3, 2, Layer("L", 3, 2, data))
+
+        Assert.That(New PointF(Configuration.X, Configuration.Y), [Is].EqualTo(camera), "the camera")
 
         Assert.That(map.Width, [Is].EqualTo(3))
         Assert.That(map.TileWidth, [Is].EqualTo(32))

@@ -60,8 +60,8 @@ Namespace Global.TiledBasic
                 ' shorter stream throws EndOfStreamException.
                 Using reader = New BinaryReader(dataStream)
                     'Create all tiles by sequentionally reading the uints
-                    For y = 0 To height - 1
-                        For x = 0 To width - 1
+                    For y As Integer = 0 To height - 1
+                        For x As Integer = 0 To width - 1
                             Tiles.Add(New TmxLayerTile(reader.ReadUInt32(), x, y))
                         Next
                     Next
