@@ -31,7 +31,7 @@ Namespace Global.TiledBasic
         ''' </summary>
         Public Property Source As String
 
-        Public Sub New(xImage As XElement, Optional tmxDir As String = "")
+        Public Sub New(xImage As XElement, tmxDir As String)
             Source = Path.Combine(tmxDir, xImage.Attribute("source"))
         End Sub
     End Class
