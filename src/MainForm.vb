@@ -87,6 +87,13 @@ Public Class MainForm
     End Sub
 
     ''' <summary>
+    ''' Closing the form, Escape's Application.Exit included, stops the timer, so no tick reaches it.
+    ''' </summary>
+    Private Sub MainForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        MainTimer.Stop()
+    End Sub
+
+    ''' <summary>
     ''' F5 calls this again, replacing the entity list with new entities.
     ''' </summary>
     Private Sub Initialize()
@@ -110,7 +117,7 @@ Public Class MainForm
             _Entities.ForEach(Sub(e As Sprite) e.Update())
             MessageDispatcher.Instance.DispatchDelayedMessages()
 
-            _SpeedCounter -= 1
+            Threading.Interlocked.Decrement(_SpeedCounter)
             ' Set once the backlog of ticks has been worked off.
             If _SpeedCounter = 0 Then _RenderScene = True
         End If
@@ -126,7 +133,7 @@ Public Class MainForm
     ''' Runs on the multimedia timer's thread, every 20 ms at the default speed.
     ''' </summary>
     Private Sub MainTimerTick(e As EventArgs)
-        _SpeedCounter += 1
+        Threading.Interlocked.Increment(_SpeedCounter)
         Game.Timer.Instance.CurrentTime += 1
 
         ' DateTime ticks are 100 ns, so dividing by 10000 gives milliseconds. For example,
@@ -161,13 +168,13 @@ Public Class MainForm
     Private Sub MainFormKeyUp(sender As Object, e As KeyEventArgs)
         Select Case e.KeyData
             Case Keys.Up
-                _Keys = GameKeys.Up
+                _Keys = GameKeys.Null
             Case Keys.Down
-                _Keys = GameKeys.Down
+                _Keys = GameKeys.Null
             Case Keys.Left
-                _Keys = GameKeys.Left
+                _Keys = GameKeys.Null
             Case Keys.Right
-                _Keys = GameKeys.Right
+                _Keys = GameKeys.Null
         End Select
     End Sub
 
@@ -189,9 +196,10 @@ Public Class MainForm
             End If
 
             UpdateGame()
+            _FpsCounter += 1
 
             ' Subtracting 5, half of cursorImageSize, centres the 10 px dot on the point.
-            e.Graphics.FillEllipse(New SolidBrush(Color.Blue), New Rectangle(CInt(_StartPosition.X) - 5, CInt(_StartPosition.Y) - 5, cursorImageSize, cursorImageSize))
+            e.Graphics.FillEllipse(Brushes.Blue, New Rectangle(CInt(_StartPosition.X) - 5, CInt(_StartPosition.Y) - 5, cursorImageSize, cursorImageSize))
 
             Dim direction As Vector = _EndPosition - _StartPosition
             ' The length is read before Normalize changes direction.
@@ -215,14 +223,15 @@ Public Class MainForm
             _Entities.ForEach(Sub(biz) e.Graphics.DrawImage(biz.Image, biz.CurrentPosition, biz.CurrentX, biz.CurrentY, biz.Width, biz.Height, GraphicsUnit.Pixel))
 
             ' Draw path and end dot
-            e.Graphics.DrawLine(New Pen(Color.Red), _StartPosition, imp)
-            e.Graphics.FillEllipse(New SolidBrush(Color.Red), New Rectangle(imp.X - 5, imp.Y - 5, cursorImageSize, cursorImageSize))
+            e.Graphics.DrawLine(Pens.Red, _StartPosition, imp)
+            e.Graphics.FillEllipse(Brushes.Red, New Rectangle(imp.X - 5, imp.Y - 5, cursorImageSize, cursorImageSize))
 
             ' Draw Text
-            e.Graphics.FillRectangle(New SolidBrush(Color.White), New Rectangle(0, 0, Width, 20))
-            e.Graphics.DrawString("Click and hold the right mouse button to drag the blue dot", Font, New SolidBrush(Color.Black), New PointF(0, 3))
-            Invalidate()
+            e.Graphics.FillRectangle(Brushes.White, New Rectangle(0, 0, Width, 20))
+            e.Graphics.DrawString("Click and hold the right mouse button to drag the blue dot", Font, Brushes.Black, New PointF(0, 3))
         Catch ex As Exception
+        Finally
+            Invalidate()
         End Try
     End Sub
 
@@ -241,7 +250,7 @@ Public Class MainForm
         If e.Button = Windows.Forms.MouseButtons.Right Then
             rightMouseButtonPressed = False
             ' On release, the cursor jumps back to the end dot, which it controls again.
-            Cursor.Position = New Point(Left + CInt(_EndPosition.X), Top + CInt(_EndPosition.Y))
+            Cursor.Position = PointToScreen(New Point(CInt(_EndPosition.X), CInt(_EndPosition.Y)))
         End If
     End Sub
 
@@ -249,7 +258,7 @@ Public Class MainForm
         If e.Button = Windows.Forms.MouseButtons.Right Then
             rightMouseButtonPressed = True
             ' Moves the cursor onto the blue dot so the drag starts from where the dot is.
-            Cursor.Position = New Point(Left + CInt(_StartPosition.X), Top + CInt(_StartPosition.Y))
+            Cursor.Position = PointToScreen(New Point(CInt(_StartPosition.X), CInt(_StartPosition.Y)))
         End If
     End Sub
 
@@ -295,7 +304,8 @@ Public Class MainForm
                 ' Only layers with exactly this name become tiles.
                 If l.Name = "TileLayer" Then
                     For Each layerTile In l.Tiles
-                        Dim tileGid As Integer = layerTile.Gid
+                        ' The tileset's tiles count from its first global id.
+                        Dim tileGid As Integer = layerTile.Gid - map.Tilesets(0).FirstGid
                         Dim tileX As Integer = layerTile.X ' e.g. tile position is (4,9)
                         Dim tileY As Integer = layerTile.Y ' so 4 is X and 9 is Y in tmx file
                         Dim horizontalFlip As Boolean = layerTile.HorizontalFlip 'flag which indicates that tile is flipped horizontally
@@ -312,6 +322,7 @@ Public Class MainForm
                         Dim tileBitmap As Bitmap = New Bitmap(tileSize, tileSize)
                         Dim g As Graphics = Graphics.FromImage(tileBitmap)
                         g.DrawImage(tiles, New Rectangle(0, 0, tileSize, tileSize), tileRectangle, GraphicsUnit.Pixel)
+                        g.Dispose()
 
 
                         ' set x position of current tile
@@ -329,7 +340,11 @@ Public Class MainForm
                 End If
             Next
 
-            _Scene.Draw(CreateGraphics())
+            tiles.Dispose()
+
+            Using g As Graphics = CreateGraphics()
+                _Scene.Draw(g)
+            End Using
 
         Catch ex As Exception
             ' Any failure ends the load here. The scene stays Nothing if the error came after

@@ -128,10 +128,11 @@ Friend NotInheritable Class MapManager
 
     Public Function ConvertIntToIndex(num As PointF) As Point
         Dim result As Point
-        ' The inverse of ConvertIndexToInt; with TileSize 32, (112, 176) gives (3, 5). Fix
-        ' truncates toward zero before clamping.
-        Dim dx As Integer = CInt(Fix((num.X - (TileSize / 2)) / TileSize))
-        Dim dy As Integer = CInt(Fix((num.Y - (TileSize / 2)) / TileSize))
+        ' The tile that holds the pixel; with TileSize 32, both its corner (96, 160) and its centre
+        ' (112, 176) give (3, 5), the inverse of ConvertIndexToInt. Fix truncates toward zero
+        ' before clamping.
+        Dim dx As Integer = CInt(Fix(num.X / TileSize))
+        Dim dy As Integer = CInt(Fix(num.Y / TileSize))
         If dx >= MapSize.Width Then
             dx = MapSize.Width - 1
         End If
@@ -163,7 +164,7 @@ Friend NotInheritable Class MapManager
 
         Do
             ' Redraws until the pick differs from the start location's numeric value.
-            DestinationInt = R.[Next](0, _Locations.Count - 1)
+            DestinationInt = R.[Next](0, _Locations.Count)
         Loop While DestinationInt = CInt(pathStart)
 
         ' The number is cast straight to LocationType; RequestDestination throws if no door has

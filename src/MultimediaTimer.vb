@@ -55,6 +55,7 @@ Public Class MultimediaTimer
     Public Sub [Stop]()
         If _TimerID <> 0 Then
             timeKillEvent(_TimerID)
+            _TimerID = 0
         End If
     End Sub
 

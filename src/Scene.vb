@@ -29,10 +29,11 @@ Public Class Scene
         Me.GetTile(x, y).isExplored = isExplored
     End Sub
 
+    ''' <summary>
+    ''' Takes the tile's column and row.
+    ''' </summary>
     Function GetTile(x As Integer, y As Integer) As Tile
-        Dim column = x \ tileSize
-        Dim row = y \ tileSize
-        Return tiles?(row * horizontalTileCount + column)
+        Return tiles?(y * horizontalTileCount + x)
     End Function
 
     Function TileFor(index As Integer) As Tile
@@ -219,7 +220,7 @@ Public Class Scene
         If j < 0 Then Return True
         If j >= verticalTileCount Then Return True
 
-        Dim hisTile = GetTile(x, y)
+        Dim hisTile = GetTile(i, j)
         If hisTile Is Nothing Then Return True
 
         ' The Mod results stay in 0 to tileSize-1 because x and y are not negative past the checks

@@ -28,14 +28,15 @@ Public Class Tile
 		' Bitmap must be set before this call. The map is indexed (x, y) and sized to the
 		' bitmap.
 		ReDim _SolidityMap(_Bitmap.Width - 1, _Bitmap.Height - 1)
+		_IsTransparent = True
+		_IsWalkable = True
 		For xi As Integer = 0 To _Bitmap.Width - 1
 			For yi As Integer = 0 To _Bitmap.Height - 1
 				Dim px As Boolean = _Bitmap.GetPixel(xi, yi).A <> 0
 				_SolidityMap(xi, yi) = px
-				' These two are overwritten for every pixel, so they end up reflecting only
-				' the last pixel scanned, the bottom-right one.
-				_IsTransparent = Not px
-				_IsWalkable = Not px
+				' One solid pixel makes the whole tile solid.
+				_IsTransparent = _IsTransparent AndAlso Not px
+				_IsWalkable = _IsWalkable AndAlso Not px
 			Next
 		Next
 

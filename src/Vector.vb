@@ -130,8 +130,7 @@ Public Structure Vector
    #Region " Overrides "
 
    Public Overrides Function Equals(obj As Object) As Boolean
-      ' An argument of another type fails the cast and throws instead of returning False.
-      Return Me.Equals(CType(obj, Vector))
+      Return TypeOf obj Is Vector AndAlso Me.Equals(CType(obj, Vector))
    End Function
 
    Public Overloads Function Equals(v As Vector) As Boolean

@@ -99,6 +99,8 @@ Public MustInherit Class Sprite
         ' Values other than 0 or 1 are ignored and the current loop type is kept.
         If inLoopType >= 0 AndAlso inLoopType <= 1 Then
             _LoopType = inLoopType
+            ' Wrapping only plays forward.
+            If _LoopType = 0 Then _LoopDirection = 1
         End If
     End Sub
 

@@ -50,7 +50,6 @@ Public Class MainFormTests
 
     <OneTimeTearDown>
     Public Sub [Stop]()
-        Field(Of MultimediaTimer)("_MainTimer").Stop()
         If _Ui.IsAlive Then _Form.Invoke(Sub() _Form.Close())
     End Sub
 
@@ -87,7 +86,7 @@ Public Class MainFormTests
     <Test, Order(3)>
     Public Sub RightButtonDragMovesTheBlueDot()
         _Form.RightButton(True)
-        Assert.That(Cursor.Position, [Is].EqualTo(New Point(_Form.Left + 150, _Form.Top + 150)))
+        Assert.That(Cursor.Position, [Is].EqualTo(_Form.Invoke(Function() _Form.PointToScreen(New Point(150, 150)))))
 
         _Form.Invoke(Sub() Cursor.Position = _Form.PointToScreen(New Point(400, 500)))
         Play(1)
@@ -115,14 +114,22 @@ Public Class MainFormTests
 End Class
 
 Public Class GameTests
-    <Test>
-    Public Sub HiHoneyImHomeStartsTheStewAndStewReadyReachesTheMiner()
+    ''' <summary>
+    ''' A miner and his wife on the shipped map, registered as MainForm registers them.
+    ''' </summary>
+    Private Shared Sub Household(ByRef miner As Miner, ByRef wife As Wife)
         MapManager.Instance.Databind("WestWorld.tmx")
-        Dim miner As New Miner(EntityType.em_Miner)
-        Dim wife As New Wife(EntityType.em_Wife)
+        miner = New Miner(EntityType.em_Miner)
+        wife = New Wife(EntityType.em_Wife)
         EntityManager.Instance.Initialize()
         EntityManager.Instance.RegisterEntity(miner)
         EntityManager.Instance.RegisterEntity(wife)
+    End Sub
+
+    <Test>
+    Public Sub HiHoneyImHomeStartsTheStewAndStewReadyReachesTheMiner()
+        Dim miner As Miner = Nothing, wife As Wife = Nothing
+        Household(miner, wife)
 
         ' The first update enters GoHomeAndSleepTilRested; the second, at the shack, greets her.
         miner.Update()
@@ -141,9 +148,58 @@ Public Class GameTests
         Assert.That(wife.Cooking, [Is].False)
     End Sub
 
-    <TestCase(5, 300, 5, 0)>
-    <TestCase(400, 5, 0, 5)>
-    <TestCase(795, 595, -5, -5)>
+    <Test>
+    Public Sub TelegramsDueAtOnceAreAllDelivered()
+        Dim miner As Miner = Nothing, wife As Wife = Nothing
+        Household(miner, wife)
+
+        MessageDispatcher.Instance.DispatchMessage(1, EntityType.em_Wife, EntityType.em_Miner, messageType.Msg_StewReady, 0)
+        MessageDispatcher.Instance.DispatchMessage(1, EntityType.em_Miner, EntityType.em_Wife, messageType.Msg_HiHoneyImHome, 0)
+        WestWorld.Game.Timer.Instance.CurrentTime += 2
+        MessageDispatcher.Instance.DispatchDelayedMessages()
+
+        Assert.That(miner.StateMachine.Current, [Is].SameAs(EatStew.Instance))
+        Assert.That(wife.StateMachine.Current, [Is].SameAs(CookStew.Instance))
+    End Sub
+
+    <Test>
+    Public Sub AMinerSentBackWhileLeavingArrivesWhereHisLocationSays()
+        Dim miner As Miner = Nothing, wife As Wife = Nothing
+        Household(miner, wife)
+        ' Rested at the shack, he sets off for the goldmine and takes a few steps.
+        For i = 1 To 60
+            miner.Update()
+        Next
+        Assert.That(miner.Location, [Is].EqualTo(LocationType.Shack))
+        Assert.That(New Point(miner.X, miner.Y), [Is].Not.EqualTo(MapManager.Instance.RequestDestination(LocationType.Shack)))
+
+        miner.ChangeDestination(LocationType.Shack)
+        For i = 1 To 100
+            miner.Update()
+        Next
+
+        Assert.That(miner.Location, [Is].EqualTo(LocationType.Shack))
+        Assert.That(New Point(miner.X, miner.Y), [Is].EqualTo(MapManager.Instance.RequestDestination(LocationType.Shack)))
+    End Sub
+
+    <Test>
+    Public Sub TheWifeComesBackFromTheBathroomToWhatSheWasDoing()
+        Dim miner As Miner = Nothing, wife As Wife = Nothing
+        Household(miner, wife)
+        wife.StateMachine.ChangeState(VisitBathroom.Instance)
+
+        ' The random call of nature comes again and again while she is there.
+        For i = 1 To 200
+            WifesGlobalState.Instance.Execute(wife)
+        Next
+        VisitBathroom.Instance.Execute(wife)
+
+        Assert.That(wife.StateMachine.Current, [Is].SameAs(DoHouseWork.Instance))
+    End Sub
+
+    <TestCase(5, 300, 50, 0)>
+    <TestCase(400, 5, 0, 50)>
+    <TestCase(795, 595, -50, -50)>
     Public Sub TheMouseAtAnEdgeScrollsTheCamera(mouseX As Integer, mouseY As Integer, dx As Single, dy As Single)
         Dim raised As PointF
         Dim handler As Utility.CameraUpdatingHandler = Sub(x, y) raised = New PointF(x, y)
@@ -160,7 +216,7 @@ End Class
 
 Public Class RulesTests
     ''' <summary>
-    ''' A 3 x 2 tile whose only opaque pixel is its top-left one.
+    ''' A 3 x 2 tile whose only opaque pixel is its top-left one; that pixel makes the tile solid.
     ''' </summary>
     <TestCase(False, False, 0, 0)>
     <TestCase(True, False, 2, 0)>
@@ -173,11 +229,27 @@ Public Class RulesTests
 
         tile.BuildSolidityMap()
 
+        Assert.That(tile.IsTransparent, [Is].False)
+        Assert.That(tile.IsWalkable, [Is].False)
         For x = 0 To 2
             For y = 0 To 1
                 Assert.That(tile.SolidityMap(x, y), [Is].EqualTo(x = solidX AndAlso y = solidY), $"pixel {x}, {y}")
             Next
         Next
+    End Sub
+
+    <Test>
+    Public Sub GetAllTilesGivesEachCellOfTheSceneInTurn()
+        Dim scene As New Scene(2, 2, 32)
+        Dim tiles As New List(Of Tile)
+        For y = 0 To 1
+            For x = 0 To 1
+                tiles.Add(New Tile(x, y, New Point(x * 32, y * 32)))
+                scene.SetTile(x, y, tiles.Last())
+            Next
+        Next
+
+        Assert.That(scene.GetAllTiles(), [Is].EqualTo(tiles))
     End Sub
 
     Private Class Walker : Inherits Sprite

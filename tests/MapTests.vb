@@ -55,7 +55,7 @@ Public Class MapTests
     <Test>
     Public Sub ObjectGroupsAndImageLayersAreRead()
         Dim map = LoadMap(1, 1, "<objectgroup name=""Doors""><object name=""Shack"" x=""48"" y=""16.5""/><object name=""Bank"" x=""0"" y=""80""/></objectgroup>" &
-                                "<imagelayer name=""Sky"" width=""1"" height=""1""><image source=""sky.png""/></imagelayer>")
+                                "<imagelayer name=""Sky""><image source=""sky.png""/></imagelayer>")
 
         Dim doors = map.ObjectGroups.Single()
         Assert.That(doors.Name, [Is].EqualTo("Doors"))
@@ -71,13 +71,14 @@ Public Class MapTests
 
     ''' <summary>
     ''' A 7 x 3 map: sidewalks along row 1, the shack's door at (0, 2) and the goldmine's at (6, 2),
-    ''' with the cells between the doors off the sidewalk.
+    ''' with the cells between the doors off the sidewalk. The shack's door object sits on its tile's
+    ''' centre, the goldmine's on its tile's top-left corner.
     ''' </summary>
     Private Shared Sub BindTown()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "westworld-town.tmx")
         IO.File.WriteAllText(path, "<map width=""7"" height=""3"" tilewidth=""32"" tileheight=""32"">" &
             Layer("sidewalks", 7, 3, "<data encoding=""csv"">0,0,0,0,0,0,0,1,1,1,1,1,1,1,0,0,0,0,0,0,0</data>") &
-            "<objectgroup name=""Doors""><object name=""Shack"" x=""16"" y=""80""/><object name=""Goldmine"" x=""208"" y=""80""/></objectgroup></map>")
+            "<objectgroup name=""Doors""><object name=""Shack"" x=""16"" y=""80""/><object name=""Goldmine"" x=""192"" y=""64""/></objectgroup></map>")
         MapManager.Instance.Databind(path)
     End Sub
 
@@ -102,5 +103,12 @@ Public Class MapTests
         Dim expected = {New Point(0, 2), New Point(0, 1), New Point(1, 1), New Point(2, 1), New Point(3, 1), New Point(4, 1), New Point(5, 1), New Point(6, 1), New Point(6, 2)}
         Assert.That(path, [Is].EqualTo(expected.Select(Function(p) New Point(p.X * 32 + 16, p.Y * 32 + 16))))
         Assert.That(path.Last(), [Is].EqualTo(MapManager.Instance.RequestDestination(LocationType.Goldmine)))
+    End Sub
+
+    <Test, Timeout(10000)>
+    Public Sub RequestRandomDrawsAnyDoorButTheStart()
+        BindTown()
+
+        Assert.That(MapManager.Instance.RequestRandom(LocationType.Shack), [Is].EqualTo(MapManager.Instance.RequestDestination(LocationType.Goldmine)))
     End Sub
 End Class

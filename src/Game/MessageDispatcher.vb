@@ -54,7 +54,8 @@ Namespace Game
 
 		Public Sub DispatchDelayedMessages()
 			Dim CurrentTime As Double = Timer.Instance.CurrentTime
-			With PriorityQ
+			' A copy is walked, so removing a delivered telegram leaves the others in place.
+			With PriorityQ.ToList()
 				For cTeleg As Integer = 0 To .Count - 1
 					' A telegram is delivered only once CurrentTime is strictly past its
 					' DispatchTime.

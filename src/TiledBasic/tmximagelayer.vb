@@ -52,10 +52,9 @@ Namespace Global.TiledBasic
         Sub New(xImageLayer As XElement, Optional tmxDir As String = "")
             ' A missing name yields Nothing.
             Name = xImageLayer.Attribute("name")
-            ' Both convert to non-nullable Integer, so the width and height attributes must be
-            ' present.
-            Width = xImageLayer.Attribute("width")
-            Height = xImageLayer.Attribute("height")
+            ' Neither attribute is saved when it is 0.
+            Width = If(CType(xImageLayer.Attribute("width"), Integer?), 0)
+            Height = If(CType(xImageLayer.Attribute("height"), Integer?), 0)
             ' Nullable conversion gives Nothing when the attribute is absent, so If falls back to
             ' the default. Boolean accepts "0" and "1" as well as "true" and "false".
             Visible = If(CType(xImageLayer.Attribute("visible"), Boolean?), True)

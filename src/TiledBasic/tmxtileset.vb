@@ -11,7 +11,13 @@ Namespace Global.TiledBasic
         ''' </summary>
         Public Property Image As TmxImage
 
+        ''' <summary>
+        ''' The global id of the tileset's first tile, as the map names it.
+        ''' </summary>
+        Public Property FirstGid As Integer
+
         Public Sub New(xTileset As XElement, tmxDir As String)
+            FirstGid = If(CType(xTileset.Attribute("firstgid"), Integer?), 1)
             ' A tileset kept in its own TSX file is read from there, relative to the map.
             Dim source As String = xTileset.Attribute("source")
             If source IsNot Nothing Then

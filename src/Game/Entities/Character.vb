@@ -27,9 +27,8 @@ Namespace Game.Entities
          _Location = StartLocation
 
          _TargetLocation = LocationType.Goldmine
-         ' The sprite starts on a random goldmine point, but Location reports StartLocation until
-         ' the first arrival.
-         _Destination = MapManager.Instance.RequestRandom(LocationType.Goldmine)
+         ' The sprite starts on the door of StartLocation, where Location says it is.
+         _Destination = MapManager.Instance.RequestDestination(StartLocation)
          X = _Destination.X
          Y = _Destination.Y
 
@@ -99,8 +98,8 @@ Namespace Game.Entities
          HasArrived = False
          _TargetLocation = TargetType
          ' When already at the target, the path is left untouched and Location already matches for
-         ' the states' checks.
-         If _Location <> TargetType Then
+         ' the states' checks. Walking away from it, a new path leads back.
+         If _Location <> TargetType OrElse _Path.Count > 0 Then
             _Path = MapManager.Instance.RequestPath(_Location, TargetType)
             _Destination = MapManager.Instance.RequestDestination(TargetType)
          End If

@@ -61,13 +61,14 @@ Namespace Game.States
         End Sub
         ''' <summary>
         ''' This needs a current state, because its Exit is called first. Enter runs here
-        ''' immediately, and Initialized is left unchanged.
+        ''' immediately, so the next Update runs Execute.
         ''' </summary>
         Public Sub ChangeState(pNewState As State(Of T))
             _Previous = _Current
             _Current.Exit(_Owner)
             _Current = pNewState
             _Current.Enter(_Owner)
+            _Current.Initialized = True
         End Sub
 
         ''' <summary>

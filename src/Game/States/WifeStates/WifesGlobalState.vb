@@ -17,7 +17,7 @@ Namespace Game.States.WifeStates
         Public Overrides Sub Execute(p As Wife)
             ' Next(0, 100) yields 0 to 99, so values 0 to 10 pass. That is 11 chances in 100 on
             ' each update.
-            If Entity.Random.Next(0, 100) <= 10 Then
+            If Entity.Random.Next(0, 100) <= 10 AndAlso Not p.StateMachine.Compare(VisitBathroom.Instance) Then
                 ' The global state runs before the current one in Update, so this switch happens
                 ' before the current state executes on that update.
                 p.StateMachine.ChangeState(VisitBathroom.Instance)
