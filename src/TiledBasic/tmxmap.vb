@@ -1,9 +1,7 @@
 #Region "Imports"
 
-Imports System.Collections.Generic
 Imports System.IO
 Imports System.Xml.Linq
-Imports System.Linq
 #End Region
 
 Namespace Global.TiledBasic

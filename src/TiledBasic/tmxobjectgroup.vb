@@ -1,8 +1,6 @@
 #Region "Imports"
 
-Imports System.Collections.Generic
 Imports System.Xml.Linq
-Imports System.Linq
 #End Region
 
 Namespace Global.TiledBasic
