@@ -159,7 +159,7 @@ Friend NotInheritable Class MapManager
     End Function
 
     Public Function RequestRandom(pathStart As LocationType) As Point
-        Dim R = New DotNetRandom()
+        Dim R = New Random()
         Dim DestinationInt As Integer = 0
 
         Do

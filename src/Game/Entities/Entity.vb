@@ -7,7 +7,7 @@ Namespace Game.Entities
 		Public MustOverride Function HandleMessage(msg As Telegram) As Boolean
 		Private Shared _NextID As Integer = 0
 
-		Private Shared _Random As New DotNetRandom()
+		Private Shared _Random As New Random()
 
 		''' <summary>
 		''' Setting UniqueID moves this past the new ID. The constructor does not.
@@ -18,11 +18,11 @@ Namespace Game.Entities
 			End Get
 		End Property
 
-		Friend Shared ReadOnly Property Random As DotNetRandom
+		Friend Shared ReadOnly Property Random As Random
 			Get
 				If _Random Is Nothing Then
 					' This branch seeds from the current millisecond, which is only 0–999.
-					_Random = New DotNetRandom(DateTime.Now.Millisecond)
+					_Random = New Random(DateTime.Now.Millisecond)
 				End If
 				Return _Random
 			End Get
