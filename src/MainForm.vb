@@ -220,7 +220,7 @@ Public Class MainForm
 
 
             ' Draws each sprite's current frame, cut from its image at CurrentX, CurrentY.
-            _Entities.ForEach(Sub(biz) e.Graphics.DrawImage(biz.Image, biz.CurrentPosition, biz.CurrentX, biz.CurrentY, biz.Width, biz.Height, GraphicsUnit.Pixel))
+            _Entities.ForEach(Sub(sprite) e.Graphics.DrawImage(sprite.Image, sprite.CurrentPosition, sprite.CurrentX, sprite.CurrentY, sprite.Width, sprite.Height, GraphicsUnit.Pixel))
 
             ' Draw path and end dot
             e.Graphics.DrawLine(Pens.Red, _StartPosition, imp)

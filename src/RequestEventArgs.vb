@@ -31,15 +31,15 @@ Public Class RequestEventArgs
         })
     End Sub
 
-    Public Sub New(TargetID As LocationType)
+    Public Sub New(Target As LocationType)
         ' Only the target is known; the start stays None.
         Me.New(New PathRequest() With { _
             .PathStart = LocationType.None, _
-            .PathTarget = TargetID _
+            .PathTarget = Target _
         })
     End Sub
 
-    Public Sub New(biz As PathRequest)
-        PathRequest = biz
+    Public Sub New(request As PathRequest)
+        PathRequest = request
     End Sub
 End Class

@@ -26,7 +26,7 @@ Public Class Scene
 
     Sub SetTileProperties(x As Integer, y As Integer, isExplored As Boolean)
         ' Throws NullReferenceException when the cell is empty.
-        Me.GetTile(x, y).isExplored = isExplored
+        Me.GetTile(x, y).IsExplored = isExplored
     End Sub
 
     ''' <summary>
@@ -145,42 +145,39 @@ Public Class Scene
     ''' </summary>
     Private Function BresenhamLine(x0 As Integer, y0 As Integer, x1 As Integer, y1 As Integer) As List(Of Point)
 
-        ' For readability
-        Dim p0 = x0, p1 = y0, p2 = x1, p3 = y1
-
         Dim coordinates As New List(Of Point)
 
-        Dim steep As Boolean = (Math.Abs(p3 - p1) > Math.Abs(p2 - p0))
+        Dim steep As Boolean = (Math.Abs(y1 - y0) > Math.Abs(x1 - x0))
 
         ' Swapping the axes on steep lines keeps the step at no more than one pixel per iteration
         ' on the other axis.
         If steep Then
-            Me.Swap(p0, p1)
-            Me.Swap(p2, p3)
+            Me.Swap(x0, y0)
+            Me.Swap(x1, y1)
         End If
 
         ' Swapping the ends lets the loop always count upward, which reverses the point order for
         ' such lines.
-        If p0 > p2 Then
-            Me.Swap(p0, p2)
-            Me.Swap(p1, p3)
+        If x0 > x1 Then
+            Me.Swap(x0, x1)
+            Me.Swap(y0, y1)
         End If
 
-        Dim deltaX As Integer = p2 - p0
-        Dim deltaY As Integer = Math.Abs(p3 - p1)
+        Dim deltaX As Integer = x1 - x0
+        Dim deltaY As Integer = Math.Abs(y1 - y0)
 
         Dim err As Integer = 0
 
         Dim yStep As Integer
-        Dim Y As Integer = p1
+        Dim Y As Integer = y0
 
-        If p1 < p3 Then
+        If y0 < y1 Then
             yStep = 1
         Else
             yStep = -1
         End If
 
-        For i = p0 To p2
+        For i = x0 To x1
 
             If steep Then
                 coordinates.Add(New Point(Y, i))
@@ -220,19 +217,19 @@ Public Class Scene
         If j < 0 Then Return True
         If j >= verticalTileCount Then Return True
 
-        Dim hisTile = GetTile(i, j)
-        If hisTile Is Nothing Then Return True
+        Dim tile = GetTile(i, j)
+        If tile Is Nothing Then Return True
 
         ' The Mod results stay in 0 to tileSize-1 because x and y are not negative past the checks
         ' above.
         Dim p = x Mod tileSize
         Dim q = y Mod tileSize
 
-        Return Not hisTile.SolidityMap(p, q)
+        Return Not tile.SolidityMap(p, q)
 
     End Function
 
-    Public Sub xDraw(g As Graphics)
+    Public Sub DrawTiles(g As Graphics)
         For i = 0 To horizontalTileCount - 1
             For j = 0 To verticalTileCount - 1
                 Dim tile = tiles(j * horizontalTileCount + i)
@@ -291,21 +288,21 @@ Public Class Scene
         ' Corner tiles are yielded by both loops, so callers see them twice.
         For pX = xMinus To xPlus
 
-            Dim hisTile = GetTile(pX, yMinus)
-            Yield hisTile
+            Dim tile = GetTile(pX, yMinus)
+            Yield tile
 
-            hisTile = GetTile(pX, yPlus)
-            Yield hisTile
+            tile = GetTile(pX, yPlus)
+            Yield tile
 
         Next
 
         For pY = yMinus To yPlus
 
-            Dim hisTile = GetTile(xMinus, pY)
-            Yield hisTile
+            Dim tile = GetTile(xMinus, pY)
+            Yield tile
 
-            hisTile = GetTile(xPlus, pY)
-            Yield hisTile
+            tile = GetTile(xPlus, pY)
+            Yield tile
 
         Next
 

@@ -14,7 +14,7 @@ Public Class Tile
 	Public ReadOnly Property Location As Point
 	Public ReadOnly Property IsTransparent As Boolean
 	Public ReadOnly Property IsWalkable As Boolean
-	Public Property isExplored As Boolean
+	Public Property IsExplored As Boolean
 
 	Sub New(inX As Integer, inY As Integer, MapLocation As Point)
 		X = inX
@@ -42,31 +42,31 @@ Public Class Tile
 
 		'Flip it horizontally if the variable is true
 		If _HorizontalFlip = True Then
-			Dim NewSoildityMap(_Bitmap.Width - 1, _Bitmap.Height - 1) As Boolean
+			Dim NewSolidityMap(_Bitmap.Width - 1, _Bitmap.Height - 1) As Boolean
 			' The source column counts down while the target counts up. With width 16, column
 			' 0 reads from column 15.
 			Dim CurrentPixel As Integer = _Bitmap.Width - 1
 			For xi As Integer = 0 To _Bitmap.Width - 1
 				For yi As Integer = 0 To _Bitmap.Height - 1
-					NewSoildityMap(xi, yi) = SolidityMap(CurrentPixel, yi)
+					NewSolidityMap(xi, yi) = SolidityMap(CurrentPixel, yi)
 				Next
 				CurrentPixel -= 1
 			Next
-			_SolidityMap = NewSoildityMap
+			_SolidityMap = NewSolidityMap
 		End If
 
 		'Flip it vertically if the variable is true
 		If _VerticalFlip = True Then
-			Dim NewSoildityMap(_Bitmap.Width - 1, _Bitmap.Height - 1) As Boolean
+			Dim NewSolidityMap(_Bitmap.Width - 1, _Bitmap.Height - 1) As Boolean
 			' This runs after the horizontal flip, so setting both flags gives a 180° turn.
 			Dim CurrentPixel As Integer = _Bitmap.Height - 1
 			For yi As Integer = 0 To _Bitmap.Height - 1
 				For xi As Integer = 0 To _Bitmap.Width - 1
-					NewSoildityMap(xi, yi) = SolidityMap(xi, CurrentPixel)
+					NewSolidityMap(xi, yi) = SolidityMap(xi, CurrentPixel)
 				Next
 				CurrentPixel -= 1
 			Next
-			_SolidityMap = NewSoildityMap
+			_SolidityMap = NewSolidityMap
 		End If
 	End Sub
 End Class

@@ -68,15 +68,15 @@ Public Structure Vector
    ''' <summary>
    ''' Calculates the dot product of this and another vector.
    ''' </summary>
-   ''' <param name="vector_Renamed">The vector to calculate the dot product with.</param>
+   ''' <param name="other">The vector to calculate the dot product with.</param>
    ''' <returns>The dot product.</returns>
-   Public Function DotProduct(vector_Renamed As Vector) As Single
-      Return X * vector_Renamed.X + Y * vector_Renamed.Y
+   Public Function DotProduct(other As Vector) As Single
+      Return X * other.X + Y * other.Y
    End Function
 
-   Public Function DistanceTo(vector_Renamed As Vector) As Single
+   Public Function DistanceTo(other As Vector) As Single
       ' Euclidean distance. From (0,0) to (3,4) it is 5.
-      Return CSng(Math.Sqrt(Math.Pow(vector_Renamed.X - X, 2) + Math.Pow(vector_Renamed.Y - Y, 2)))
+      Return CSng(Math.Sqrt(Math.Pow(other.X - X, 2) + Math.Pow(other.Y - Y, 2)))
    End Function
 
    #End Region

@@ -72,14 +72,14 @@ Namespace Global.TiledBasic
                 ' Tile count follows the number of entries, not width * height. An empty entry,
                 ' such as a trailing comma, makes UInt32.Parse throw.
                 Dim arr = csv.Split(","c)
-                For Each gid In arr
+                For Each entry In arr
                     ' Trim removes the line breaks between rows.
-                    Dim row As UInt32 = UInt32.Parse(gid.Trim())
+                    Dim gid As UInt32 = UInt32.Parse(entry.Trim())
                     Dim x As Integer = arrayIndex Mod width
                     ' Example: width 10, index 23 gives x 3, y 2. A width of 0 throws at the Mod
                     ' above.
                     Dim y As Integer = Fix((arrayIndex / width))
-                    Tiles.Add(New TmxLayerTile(row, x, y))
+                    Tiles.Add(New TmxLayerTile(gid, x, y))
                     arrayIndex += 1
                 Next
             ElseIf encoding Is Nothing Then

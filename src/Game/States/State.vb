@@ -20,7 +20,7 @@ Namespace Game.States
         Public Overridable Sub Dispose()
         End Sub
 
-        Public Overridable Function OnMessage(p1 As T, p2 As Telegram) As Boolean
+        Public Overridable Function OnMessage(p As T, msg As Telegram) As Boolean
             Return False
         End Function
     End Class
