@@ -138,7 +138,7 @@ Public Class MainForm
 
         ' DateTime ticks are 100 ns, so dividing by 10000 gives milliseconds. For example,
         ' 200000 ticks gives 20 ms.
-        Dim diff As Long = CInt((DateTime.Now.Ticks - LastTime) \ 10000)
+        Dim diff As Long = (DateTime.Now.Ticks - LastTime) \ 10000
         LastTime = DateTime.Now.Ticks
 
         ' Passes the elapsed milliseconds along with the mouse position and form size.
@@ -312,7 +312,7 @@ Public Class MainForm
                         Dim verticalFlip As Boolean = layerTile.VerticalFlip 'flag which indicates that tile is flipped vertically
 
                         'Calculates row and col of tile in tileset row 
-                        Dim row As Integer = CInt(Math.Floor(CDbl(tileGid) / CDbl(numTilesHorizontal)))
+                        Dim row As Integer = CInt(Math.Floor(tileGid / numTilesHorizontal))
                         Dim col As Integer = tileGid Mod numTilesHorizontal
 
                         ' For example, gid 19 with 8 tiles per row gives row 2, col 3. With 32

@@ -112,8 +112,7 @@ Friend NotInheritable Class MapManager
 
             For i As Integer = 0 To result.Count - 1
                 'Convert the points to in-game points
-                Dim pt As Point = ConvertIndexToInt(result(i))
-                _Path.Enqueue(pt)
+                _Path.Enqueue(ConvertIndexToInt(result(i)))
             Next
 
         End If
@@ -122,12 +121,10 @@ Friend NotInheritable Class MapManager
 
     Public Function ConvertIndexToInt(index As Point) As Point
         ' The tile centre in pixels; with TileSize 32, index (3, 5) gives (112, 176).
-        Dim result As New Point(index.X * TileSize + (TileSize / 2), index.Y * TileSize + (TileSize / 2))
-        Return result
+        Return New Point(index.X * TileSize + (TileSize / 2), index.Y * TileSize + (TileSize / 2))
     End Function
 
     Public Function ConvertIntToIndex(num As PointF) As Point
-        Dim result As Point
         ' The tile that holds the pixel; with TileSize 32, both its corner (96, 160) and its centre
         ' (112, 176) give (3, 5), the inverse of ConvertIndexToInt. Fix truncates toward zero
         ' before clamping.
@@ -149,13 +146,11 @@ Friend NotInheritable Class MapManager
             dy = 0
         End If
 
-        result = New Point(dx, dy)
-
-        Return result
+        Return New Point(dx, dy)
     End Function
 
     Public Function RequestDestination(pathTarget As LocationType) As Point
-        Return ConvertIndexToInt((_Locations(pathTarget)))
+        Return ConvertIndexToInt(_Locations(pathTarget))
     End Function
 
     Public Function RequestRandom(pathStart As LocationType) As Point
@@ -164,7 +159,7 @@ Friend NotInheritable Class MapManager
 
         Do
             ' Redraws until the pick differs from the start location's numeric value.
-            DestinationInt = R.[Next](0, _Locations.Count)
+            DestinationInt = R.Next(0, _Locations.Count)
         Loop While DestinationInt = CInt(pathStart)
 
         ' The number is cast straight to LocationType; RequestDestination throws if no door has

@@ -41,7 +41,7 @@ Public Class Tile
 		Next
 
 		'Flip it horizontally if the variable is true
-		If _HorizontalFlip = True Then
+		If _HorizontalFlip Then
 			Dim NewSolidityMap(_Bitmap.Width - 1, _Bitmap.Height - 1) As Boolean
 			' The source column counts down while the target counts up. With width 16, column
 			' 0 reads from column 15.
@@ -56,7 +56,7 @@ Public Class Tile
 		End If
 
 		'Flip it vertically if the variable is true
-		If _VerticalFlip = True Then
+		If _VerticalFlip Then
 			Dim NewSolidityMap(_Bitmap.Width - 1, _Bitmap.Height - 1) As Boolean
 			' This runs after the horizontal flip, so setting both flags gives a 180° turn.
 			Dim CurrentPixel As Integer = _Bitmap.Height - 1

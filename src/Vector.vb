@@ -19,8 +19,7 @@ Public Structure Vector
    End Function
 
    Public Shared Function FromPoint(x As Integer, y As Integer) As Vector
-      Dim vector_Renamed As New Vector(x, y)
-      Return vector_Renamed
+      Return New Vector(x, y)
    End Function
 
    #Region " Constructors "
@@ -61,8 +60,7 @@ Public Structure Vector
    Public Function GetNormalized() As Vector
       ' This has the same zero-length rule as Normalize, but it leaves this vector unchanged.
       Dim m As Single = Magnitude
-      Dim v As New Vector(X / m, Y / m)
-      Return v
+      Return New Vector(X / m, Y / m)
    End Function
 
    ''' <summary>
@@ -93,36 +91,30 @@ Public Structure Vector
    End Operator
 
    Public Shared Operator +(a As Vector, b As Vector) As Vector
-      Dim v As New Vector(a.X + b.X, a.Y + b.Y)
-      Return v
+      Return New Vector(a.X + b.X, a.Y + b.Y)
    End Operator
 
    Public Shared Operator -(a As Vector) As Vector
-      Dim v As New Vector(-a.X, -a.Y)
-      Return v
+      Return New Vector(-a.X, -a.Y)
    End Operator
 
    Public Shared Operator -(a As Vector, b As Vector) As Vector
-      Dim v As New Vector(a.X - b.X, a.Y - b.Y)
-      Return v
+      Return New Vector(a.X - b.X, a.Y - b.Y)
    End Operator
 
    Public Shared Operator *(a As Vector, b As Single) As Vector
-      Dim v As New Vector(a.X * b, a.Y * b)
-      Return v
+      Return New Vector(a.X * b, a.Y * b)
    End Operator
 
    Public Shared Operator *(a As Vector, b As Integer) As Vector
-      Dim v As New Vector(a.X * b, a.Y * b)
-      Return v
+      Return New Vector(a.X * b, a.Y * b)
    End Operator
 
    ''' <summary>
    ''' The product is narrowed back to Single, so Double precision is lost.
    ''' </summary>
    Public Shared Operator *(a As Vector, b As Double) As Vector
-      Dim v As New Vector(CSng(a.X * b), CSng(a.Y * b))
-      Return v
+      Return New Vector(CSng(a.X * b), CSng(a.Y * b))
    End Operator
 
    #End Region
@@ -158,7 +150,7 @@ Public Structure Vector
    Public Overloads Function ToString(rounded As Boolean) As String
       If rounded Then
          ' Math.Round rounds halves to even, so 2.5 gives 2 and 3.5 gives 4.
-         Return CInt((Math.Round(X))) & ", " & CInt((Math.Round(Y)))
+         Return CInt(Math.Round(X)) & ", " & CInt(Math.Round(Y))
       End If
       Return ToString()
    End Function

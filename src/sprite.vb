@@ -162,17 +162,16 @@ Public MustInherit Class Sprite
         If FrameDirection = 0 Then
             ' Example: facing Right (64), frame 2, width 32, FrameDirection 1 gives CurrentX =
             ' SourceX + 64 and CurrentY = 64.
-            yPos = CInt(yPos + _CurrentFrame * _Height)
+            yPos += _CurrentFrame * _Height
         Else
-            xPos = CInt(xPos + _CurrentFrame * _Width)
+            xPos += _CurrentFrame * _Width
         End If
         ' Saved after the comparison, so the next Update detects movement made since this one.
         _LastX = X
         _LastY = Y
         ' Screen rectangle is offset by Configuration.X and Configuration.Y, and uses the
         ' unscaled Width and Height.
-        Dim rect As New Rectangle(New Point(CInt(X + Configuration.X), CInt(Y + Configuration.Y)), New Size(_Width, _Height))
-        _CurrentPosition = rect
+        _CurrentPosition = New Rectangle(New Point(CInt(X + Configuration.X), CInt(Y + Configuration.Y)), New Size(_Width, _Height))
         _CurrentX = xPos
         _CurrentY = yPos
 

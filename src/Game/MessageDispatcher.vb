@@ -44,8 +44,7 @@ Namespace Game
 			If delay <= 0.0 Then
 				Discharge(pReceiver, telegram)
 			Else
-				Dim CurrentTime As Double = Timer.Instance.CurrentTime
-				telegram.DispatchTime = CurrentTime + delay
+				telegram.DispatchTime = Timer.Instance.CurrentTime + delay
 
 				' Enter the telegram in the queue
 				PriorityQ.Add(telegram)

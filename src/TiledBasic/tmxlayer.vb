@@ -78,7 +78,7 @@ Namespace Global.TiledBasic
                     Dim x As Integer = arrayIndex Mod width
                     ' Example: width 10, index 23 gives x 3, y 2. A width of 0 throws at the Mod
                     ' above.
-                    Dim y As Integer = Fix((arrayIndex / width))
+                    Dim y As Integer = arrayIndex \ width
                     Tiles.Add(New TmxLayerTile(gid, x, y))
                     arrayIndex += 1
                 Next
@@ -88,7 +88,7 @@ Namespace Global.TiledBasic
                     ' Converts to UInt32, so every tile element needs a gid attribute.
                     Dim gid As UInt32 = tile.Attribute("gid")
                     Dim x As Integer = arrayIndex Mod width
-                    Dim y As Integer = Fix((arrayIndex / width))
+                    Dim y As Integer = arrayIndex \ width
                     Tiles.Add(New TmxLayerTile(gid, x, y))
                     arrayIndex += 1
                 Next

@@ -43,7 +43,7 @@ Namespace Game.Entities
 
          _MoveTimer += 1
          ' A step is taken only when the accumulated count is an exact multiple of 20.
-         If HasArrived = False And _MoveTimer Mod 20 = 0 Then 'only move every 20 frames
+         If Not HasArrived AndAlso _MoveTimer Mod 20 = 0 Then 'only move every 20 frames
             If _WaitTime <= 0 Then
                If _Path.Count > 0 Then 'We have more distance to go 
                   Dim p As Point = _Path.Dequeue
@@ -75,11 +75,8 @@ Namespace Game.Entities
 
       <Description("Alter the velocity of the specified sprite to go toward a specified location.  Force is how hard to push the sprite in tenths of a pixel per frame per frame")>
       Private Sub PushTowardPoint(Target As Point, Force As Integer)
-         Dim tx As Integer = Target.X
-         Dim ty As Integer = Target.Y
-
-         Dim desiredX As Double = tx - X
-         Dim desiredY As Double = ty - Y
+         Dim desiredX As Double = Target.X - X
+         Dim desiredY As Double = Target.Y - Y
 
          Dim distance As Double = Math.Sqrt(desiredX * desiredX + desiredY * desiredY)
 

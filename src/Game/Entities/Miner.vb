@@ -43,11 +43,7 @@ Namespace Game.Entities
 
       Public Function Fatigued() As Boolean
          ' This is strictly above 5, so fatigue must reach 6 before it counts.
-         If _Fatigue > 5 Then
-            Return True
-         Else
-            Return False
-         End If
+         Return _Fatigue > 5
       End Function
 
       Public Sub DecreaseFatigue()
@@ -64,11 +60,7 @@ Namespace Game.Entities
 
       Public Function Thirsty() As Boolean
          ' At one point per dig, he gets thirsty after five digs.
-         If _Thirst >= 5 Then
-            Return True
-         Else
-            Return False
-         End If
+         Return _Thirst >= 5
       End Function
 
       Public Sub BuyAndDrinkAWhiskey()

@@ -31,7 +31,7 @@ Namespace Game.States.MinerStates
 
             ' Rest continues until fatigue drops to 5 or below. Fatigue 8, for example, takes
             ' three updates.
-            If p.Fatigued = False Then
+            If Not p.Fatigued Then
                p.StateMachine.ChangeState(EnterMineAndDigForNugget.Instance)
             Else
                p.DecreaseFatigue()
