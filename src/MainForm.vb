@@ -99,8 +99,8 @@ Public Class MainForm
     Private Sub Initialize()
         _Entities = New List(Of Sprite)
 
-        Dim Miner = New Entities.Miner(0)
-        Dim Wife = New Entities.Wife(1)
+        Dim Miner = New Entities.Miner(EntityType.em_Miner)
+        Dim Wife = New Entities.Wife(EntityType.em_Wife)
 
         EntityManager.Instance.Initialize()
         EntityManager.Instance.RegisterEntity(Miner)

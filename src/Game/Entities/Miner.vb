@@ -38,12 +38,12 @@ Namespace Game.Entities
 
       Public Function PocketsFull() As Boolean
          ' Three nuggets fill his pockets.
-         Return _GoldCarried >= 3
+         Return _GoldCarried >= Constants.MaxNuggets
       End Function
 
       Public Function Fatigued() As Boolean
          ' This is strictly above 5, so fatigue must reach 6 before it counts.
-         Return _Fatigue > 5
+         Return _Fatigue > Constants.TirednessThreshold
       End Function
 
       Public Sub DecreaseFatigue()
@@ -60,7 +60,7 @@ Namespace Game.Entities
 
       Public Function Thirsty() As Boolean
          ' At one point per dig, he gets thirsty after five digs.
-         Return _Thirst >= 5
+         Return _Thirst >= Constants.ThirstLevel
       End Function
 
       Public Sub BuyAndDrinkAWhiskey()

@@ -27,7 +27,7 @@ Namespace Game.States.MinerStates
 				If p.Thirsty() Then
 					p.BuyAndDrinkAWhiskey()
 					' If enough money then go home
-					If p.Wealth >= 5 Then
+					If p.Wealth >= Constants.ComfortLevel Then
 						p.StateMachine.ChangeState(GoHomeAndSleepTilRested.Instance)
 					Else
 						p.StateMachine.ChangeState(EnterMineAndDigForNugget.Instance)

@@ -29,7 +29,7 @@ Namespace Game.States.MinerStates
 				p.GoldCarried = 0
 
 				' Wealthy enough to have a well earned rest?
-				If p.Wealth >= 5 Then
+				If p.Wealth >= Constants.ComfortLevel Then
 					' Yes, home we go then
 					p.StateMachine.ChangeState(GoHomeAndSleepTilRested.Instance)
 				Else

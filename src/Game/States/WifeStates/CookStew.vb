@@ -39,7 +39,7 @@ Namespace Game.States.WifeStates
 			Select Case inTelegram.Message
 				Case messageType.Msg_StewReady
 					' Let hubby know the stew is ready
-					MessageDispatcher.Instance.DispatchMessage(MessageDispatcher.SEND_MSG_IMMEDIATELY, p.UniqueID, EntityType.em_Miner, messageType.Msg_StewReady, 0)
+					MessageDispatcher.Instance.DispatchMessage(MessageDispatcher.SEND_MSG_IMMEDIATELY, p.UniqueID, EntityType.em_Miner, messageType.Msg_StewReady, MessageDispatcher.NO_ADDITIONAL_INFO)
 
 					' Clearing the flag lets the next cooking round set a new reminder.
 					p.Cooking = False

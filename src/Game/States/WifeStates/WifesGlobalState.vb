@@ -31,10 +31,10 @@ Namespace Game.States.WifeStates
         End Sub
 
         Public Overrides Function OnMessage(p As Wife, msg As Telegram) As Boolean
-            ' Only message 0 is handled here. Any other value returns False, meaning the message
+            ' Only HiHoneyImHome is handled here. Any other value returns False, meaning the message
             ' is unhandled.
             Select Case msg.Message
-                Case 0
+                Case messageType.Msg_HiHoneyImHome
                     p.StateMachine.ChangeState(CookStew.Instance)
                     Return True
             End Select
