@@ -229,9 +229,8 @@ Public Class MainForm
             ' Draw Text
             e.Graphics.FillRectangle(Brushes.White, New Rectangle(0, 0, Width, 20))
             e.Graphics.DrawString("Click and hold the right mouse button to drag the blue dot", Font, Brushes.Black, New PointF(0, 3))
-        Catch ex As Exception
-        Finally
             Invalidate()
+        Catch ex As Exception
         End Try
     End Sub
 
